@@ -167,7 +167,7 @@ Module Usb
                                     sPortName = Left$(sPortName, nPortNameLength)
                                     ' Cut off the trailing '\0'.
                                     Do While Len(sPortName) > 0
-                                        If Right$(sPortName, 1) = Chr$(0) Then
+                                        If Right$(sPortName, 1) = Chr(0) Then
                                             sPortName = Left$(sPortName, Len(sPortName) - 1)
                                         Else
                                             Exit Do

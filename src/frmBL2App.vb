@@ -669,7 +669,7 @@ Public Class frmBL2App
             sCmd = Format(Year(dt), "")
             sCmd = Strings.Right(sCmd, 2)
             sCmd = sCmd & Format(Month(dt), "00")
-            sCmd = sCmd & Format(Day(dt), "00")
+            sCmd = sCmd & Format(dt.Day, "00")
             sCmd = sCmd & Format(Hour(dt), "00")
             sCmd = sCmd & Format(Minute(dt), "00")
 
