@@ -4,6 +4,7 @@ Public Class StartTests
     Public Sub StartLoadsSettingsSpeciesAndSwitches()
         Dim sIni As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "BL2.INI")
         Dim sData As String = IO.Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "DATA")
+        Run(Sub() MainWindow().Dispose())
         IO.File.Delete(sIni)
         If IO.Directory.Exists(sData) Then IO.Directory.Delete(sData, True)
         Run(Sub()
