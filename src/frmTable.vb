@@ -265,6 +265,7 @@ Public Class frmTable
         Grid1.Columns(0).FillWeight = 175
         ' disable resize
         Grid1.AllowUserToResizeColumns = False
+        Grid1.AllowUserToAddRows = False
         Grid1.AllowUserToOrderColumns = False
         Grid1.AllowUserToResizeRows = False
         Grid1.ColumnHeadersHeightSizeMode = DataGridViewColumnHeadersHeightSizeMode.DisableResizing

@@ -10,6 +10,9 @@ Public Class ReadDeviceTests
         dev.Description = "Barn 2"
         WithLogger(dev, Sub() Run(Sub()
                                       Dim f = MainWindow()
+                                      For Each sFile In IO.Directory.GetFiles(IO.Path.Combine(sAppPath, "DATA"))
+                                          IO.File.Delete(sFile)
+                                      Next
                                       Click(f, "btnRead")
                                       Assert.Empty(Messages)
                                       Assert.Equal("Update complete, read 3 records.", f.txtStatus.Text)

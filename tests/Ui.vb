@@ -21,12 +21,16 @@ Public Module Ui
         End If
         Dim failure As Exception = Nothing
         Dim done As New Threading.ManualResetEvent(False)
+        Dim runStep As Action = Sub()
+                                 Messages.Clear()
+                                 answers.Clear()
+                                 For Each r In replies : answers.Enqueue(r) : Next
+                                 body()
+                             End Sub
+        If Threading.Thread.CurrentThread Is thread Then runStep() : Return
         work.Add(Sub()
-                     Messages.Clear()
-                     answers.Clear()
-                     For Each r In replies : answers.Enqueue(r) : Next
                      Try
-                         body()
+                         runStep()
                      Catch ex As Exception
                          failure = ex
                      End Try
