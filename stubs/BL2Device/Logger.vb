@@ -20,7 +20,7 @@ Public Class Logger
     ''' <summary>The current sensor reading, which M reports.</summary>
     Public Reading() As Double = {0, 0, 0, 0, 0}
     ''' <summary>Program memory, 3 bytes (low byte first) an instruction, 2 addresses apart.</summary>
-    Public Flash(&H10000 \ 2 * 3 - 1) As Byte
+    Public Flash((&H10000 \ 2) * 3 - 1) As Byte
     Public FirmwareBlocks As Integer
     Public Received As New List(Of String)
 
@@ -80,6 +80,7 @@ Public Class Logger
     ''' <summary>Logs a reading while there is room, tripping the latch of any limit it passes.</summary>
     Public Sub LogRecord(dRecord() As Double)
         If Records.Count >= Capacity Then Return
+        ReDim Preserve dRecord(4)
         Records.Add(dRecord)
         Reading = dRecord
         If dRecord(1) > RhHi / 256 Or dRecord(1) < RhLo / 256 Then Mem(RH_LATCH) = 0
@@ -244,7 +245,7 @@ Public Class Logger
             bXor = bXor Xor b(i)
         Next
         If bXor <> b(99) Then Return Ascii("*E" & vbCrLf)
-        Dim nOffset As Integer = (b(1) * 256 + b(2)) \ 2 * 3
+        Dim nOffset As Integer = ((b(1) * 256 + b(2)) \ 2) * 3
         For i As Integer = 0 To 31
             For j As Integer = 0 To 2
                 Flash(nOffset + i * 3 + j) = b(3 + i * 3 + 2 - j)
