@@ -1,9 +1,7 @@
 Public Class ChartTests
 
     Private Shared Function Chart() As frmChart
-        Dim f As frmChart = Global.Zenlenor.BL2.My.MyProject.Forms.frmChart
-        f.Show()
-        Return f
+        Return Shown(Global.Zenlenor.BL2.My.MyProject.Forms.frmChart)
     End Function
 
     <Fact>

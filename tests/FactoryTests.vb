@@ -34,8 +34,7 @@ Public Class FactoryTests
     Private Shared Function Program(dev As Logger, sHex As String, answer As DialogResult) As frmFirmware
         Dim f As frmFirmware = Nothing
         WithLogger(dev, Sub() Run(Sub()
-                                      f = Global.Zenlenor.BL2.My.MyProject.Forms.frmFirmware
-                                      f.Show()
+                                      f = Shown(Global.Zenlenor.BL2.My.MyProject.Forms.frmFirmware)
                                       FilePath = sHex
                                       Run(Sub() Click(f, "btnOpen"), answer)
                                   End Sub))

@@ -1,9 +1,7 @@
 Public Class TableTests
 
     Private Shared Function Table() As frmTable
-        Dim f As frmTable = Global.Zenlenor.BL2.My.MyProject.Forms.frmTable
-        f.Show()
-        Return f
+        Return Shown(Global.Zenlenor.BL2.My.MyProject.Forms.frmTable)
     End Function
 
     Private Shared Function LogFile(sName As String, sText As String) As String
@@ -63,8 +61,7 @@ Public Class TableTests
     Public Sub SettingsCloseWritesTheIniAndTheCaption()
         Run(Sub()
                 Dim main = MainWindow()
-                Dim f As frmSettings = Global.Zenlenor.BL2.My.MyProject.Forms.frmSettings
-                f.Show()
+                Dim f = Shown(Global.Zenlenor.BL2.My.MyProject.Forms.frmSettings)
                 f.cboSpecies2.SelectedIndex = 2
                 f.optTempC.Checked = True
                 f.chkDew.Checked = False

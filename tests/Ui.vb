@@ -100,6 +100,12 @@ Public Module Ui
         Return f
     End Function
 
+    ''' <summary>Shows a form of the program and returns it.</summary>
+    Public Function Shown(Of T As Form)(f As T) As T
+        f.Show()
+        Return f
+    End Function
+
     ''' <summary>Plugs a logger stand-in in as COM7 beside the program, runs body, unplugs it.</summary>
     Public Sub WithLogger(dev As BL2Device.Logger, body As Action)
         Dim plug As New BL2Device.UsbPlug(dev, 7, Environment.CurrentDirectory)
