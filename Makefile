@@ -1,6 +1,6 @@
 # make: builds the program, its stand-ins and the tests.  make test: also runs the tests (needs an
-# X display).  make run: starts the program.  make device ARGS="records.txt --sensor 80": plugs a
-# logger stand-in in beside the program (see README.md).
+# X display).  After a build, make run starts the program and make device ARGS="records.txt
+# --sensor 80" plugs a logger stand-in in beside it (see README.md).
 OUT  = src/bin/Debug/net48
 LIBS = stubs/bin/libkernel32.so stubs/bin/libsetupapi.so stubs/bin/libadvapi32.so stubs/bin/libptyshim.so
 MONO = env MONO_IOMAP=all LD_LIBRARY_PATH=$(CURDIR)/stubs/bin LD_PRELOAD=$(CURDIR)/stubs/bin/libptyshim.so mono
@@ -22,10 +22,10 @@ test: all
 	failed=$$(grep -o 'failed="[0-9]*"' result.xml | head -1 | tr -dc 0-9); \
 	echo "$${passed:-0} passed, $${failed:-1} failed"; [ "$${failed:-1}" = 0 ] && [ "$${passed:-0}" != 0 ]
 
-run: all
+run:
 	cd $(OUT) && $(MONO) ZenlenorBL2.exe
 
-device: all
+device:
 	mono stubs/BL2Device/bin/Debug/net48/BL2Device.exe --dir $(OUT) $(ARGS)
 
 .PHONY: all test run device
