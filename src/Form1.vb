@@ -26,8 +26,9 @@ Public Class Form1
     End Property
 
     ''' <summary>
-    ''' Each side moves its index before using the slot. Read only after queuenotempty is true,
-    ''' because on an empty queue the get moves QueueOut past QueueIn.
+    ''' The reader moves its index before using the slot; the writer fills the next slot before
+    ''' moving its index onto it. Read only after queuenotempty is true, because on an empty queue
+    ''' the get moves QueueOut past QueueIn.
     ''' </summary>
     Public Shared Property inqueue As Byte
         Get
@@ -42,12 +43,14 @@ Public Class Form1
 
         Set(ByVal value As Byte)
             ' The wrap is done by hand because adding 1 to a Byte holding 255 throws an overflow.
+            Dim NextIn As Byte
             If QueueIn = 255 Then
-                QueueIn = 0
+                NextIn = 0
             Else
-                QueueIn = QueueIn + 1
+                NextIn = QueueIn + 1
             End If
-            Queue(QueueIn) = value
+            Queue(NextIn) = value
+            QueueIn = NextIn
         End Set
     End Property
     Public Shared ReadOnly Property queuenotempty As Boolean

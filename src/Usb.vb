@@ -191,9 +191,9 @@ Module Usb
                                     Else  ' Impossibly short COM port name
                                         MsgBox("ERROR: GetUsbDevicePort: Short port name!", vbCritical)
                                     End If
-
-                                    RegCloseKey(hDeviceRegistryKey)
                                 End If
+
+                                RegCloseKey(hDeviceRegistryKey)
                             End If
                         End If
                     End If

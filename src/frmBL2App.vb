@@ -354,6 +354,7 @@ Public Class frmBL2App
 
         ' Draw the text
         g.DrawString(sText, font, Brushes.Black, x, y)
+        font.Dispose()
 
     End Sub
 
@@ -2494,7 +2495,15 @@ Public Class frmBL2App
             If nPort > 0 Then
                 sPort = "COM" & Format(nPort, "")
 
-                myPort = My.Computer.Ports.OpenSerialPort(sPort)
+                Try
+                    myPort = My.Computer.Ports.OpenSerialPort(sPort)
+                Catch ex As Exception
+                    ' A port held by another program, or gone, is reported like a missing device.
+                    If Not isInitMode Then
+                        MsgBox(ex.Message, MsgBoxStyle.Critical, Nothing)
+                    End If
+                    Return False
+                End Try
                 myPort.BaudRate = 9600
                 myPort.DataBits = 8
                 myPort.Parity = Parity.None
@@ -2682,6 +2691,7 @@ Public Class frmBL2App
                 nSpeciesCount -= 1
             End If
         End While
+        parser.Close()
 
     End Sub
 
@@ -2904,8 +2914,11 @@ Public Class frmBL2App
 
         End If
 
-        f = Mid(sLogFile, 1, Len(sLogFile) - 4) & ".TIMING.txt"
-        My.Computer.FileSystem.WriteAllText(f, s, False)
+        ' An empty log saves no log file, so there is no name for the report beside it.
+        If sLogFile <> "" Then
+            f = Mid(sLogFile, 1, Len(sLogFile) - 4) & ".TIMING.txt"
+            My.Computer.FileSystem.WriteAllText(f, s, False)
+        End If
 
         f = "BL2-TIMING.CSV"
         If Not My.Computer.FileSystem.FileExists(f) Then

@@ -192,7 +192,7 @@ Public Class frmChart
         Chart1.ChartAreas(0).CursorX.IsUserEnabled = True
         Chart1.ChartAreas(0).CursorX.IsUserSelectionEnabled = True
 
-        Debug.Print("DrawChart = " & Format(Now.Subtract(dStartDate).Milliseconds, "0") & "ms")
+        Debug.Print("DrawChart = " & Format(Now.Subtract(dStartDate).TotalMilliseconds, "0") & "ms")
 
     End Sub
 

@@ -85,8 +85,8 @@ Public Class frmFirmware
                         'EOF record
                         Exit Do
                     Else
-                        ' The message is shown, but the loop goes on with the next line.
                         MsgBox("ERROR: The HEX file contains an unhandled record type: " & sRectyp, MsgBoxStyle.Critical)
+                        Return 1
                     End If
                 Loop
             End Using

@@ -2,15 +2,17 @@ Public Class frmSettings
     Private Sub frmSettings_FormClosing(sender As Object, e As FormClosingEventArgs) Handles Me.FormClosing
 
         ' The combo index is used directly as the Species index, so the combos must keep the order
-        ' they were filled in on Load.
-        nMcSpId1 = Species(cboSpecies1.SelectedIndex).nId
-        WriteIniSetting("General", "McSp1", Format(nMcSpId1))
+        ' they were filled in on Load. With no species listed nothing is selected, and the ids stay.
+        If nSpeciesCount > 0 Then
+            nMcSpId1 = Species(cboSpecies1.SelectedIndex).nId
+            WriteIniSetting("General", "McSp1", Format(nMcSpId1))
 
-        nMcSpId2 = Species(cboSpecies2.SelectedIndex).nId
-        WriteIniSetting("General", "McSp2", Format(nMcSpId2))
+            nMcSpId2 = Species(cboSpecies2.SelectedIndex).nId
+            WriteIniSetting("General", "McSp2", Format(nMcSpId2))
 
-        nMcSpId3 = Species(cboSpecies3.SelectedIndex).nId
-        WriteIniSetting("General", "McSp3", Format(nMcSpId3))
+            nMcSpId3 = Species(cboSpecies3.SelectedIndex).nId
+            WriteIniSetting("General", "McSp3", Format(nMcSpId3))
+        End If
 
         If optTempC.Checked Then
             nCelsius = 1

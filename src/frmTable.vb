@@ -94,134 +94,134 @@ Public Class frmTable
         dStart = Now
 
         tfp = My.Computer.FileSystem.OpenTextFieldParser(sFileSpec)
-        tfp.TextFieldType = FileIO.FieldType.Delimited
-        tfp.TrimWhiteSpace = True
+        Using tfp
+            tfp.TextFieldType = FileIO.FieldType.Delimited
+            tfp.TrimWhiteSpace = True
 
-        nLogCount = 0
-        ' &HFF matches neither 40 nor 80, so no MC columns or values are used until a record sets
-        ' the type.
-        nSensorType = &HFF
+            nLogCount = 0
+            ' &HFF matches neither 40 nor 80, so no MC columns or values are used until a record sets
+            ' the type.
+            nSensorType = &HFF
 
-        Dim nFromEuro As Integer
+            Dim nFromEuro As Integer
 
-        ' Only the first 32 characters are checked. A tab anywhere in them selects tab delimiters
-        ' for the whole file; otherwise commas are used.
-        If InStr(tfp.PeekChars(32), vbTab) = 0 Then
-            ' no tabs, may have commas as delimiters if US regional   
-            nFromEuro = -1
-            tfp.Delimiters = New String() {","}
-        Else
-            ' yep, tabs and or euro commas
-            nFromEuro = 0
-            tfp.Delimiters = New String() {vbTab}
-        End If
-
-        ' Like nFromEuro, this holds only -1 (true) or 0, so the bitwise And and Not tests below
-        ' work as logical ones; any other nonzero value would not.
-        Dim nFromBL2Log As Integer           ' BL2 version of log file has decimal point in data
-
-        While Not tfp.EndOfData
-            sParts = tfp.ReadFields()
-            If sParts.Length = 0 Then
-                ' ignore it, must be empty line
+            ' Only the first 32 characters are checked. A tab anywhere in them selects tab delimiters
+            ' for the whole file; otherwise commas are used.
+            If InStr(tfp.PeekChars(32), vbTab) = 0 Then
+                ' no tabs, may have commas as delimiters if US regional   
+                nFromEuro = -1
+                tfp.Delimiters = New String() {","}
             Else
-
-                ' The count is raised before storing, so each record lands at index nLogCount - 1.
-                ' Nothing here resizes the log arrays, so they must hold at least as many entries
-                ' as the file has records.
-                nLogCount = nLogCount + 1                   ' count of records in this log
-                ' Format and sensor type are decided from the first record only and then applied
-                ' to every later line. A first temperature field with no period sets nFromBL2Log
-                ' to -1.
-                If nLogCount = 1 Then
-                    ' check if we are reading older BL2 version log file
-                    If InStr(sParts(1), ".") = 0 Then
-                        nFromBL2Log = -1
-                    Else
-                        nFromBL2Log = 0
-                    End If
-                    ' Fewer than 6 fields means type 40 (time, temperature, RH); 6 or more means
-                    ' type 80 with three MC values. A type 40 line with comma decimals splits into
-                    ' 5 fields, so it still stays below 6; a type 80 one splits into 11.
-                    If sParts.Length < 6 Then
-                        nSensorType = 40                ' older BL2 version
-                    Else
-                        nSensorType = 80                ' BL2R version
-                    End If
-                End If
-                ' if we are reading older BL2 version log file 
-                If (nFromEuro And nFromBL2Log) Then
-                    ' if it's from Euro CSV file with comma decimal marks, we have to deal with the extra comma decimal point
-                    If nSensorType = 40 Then
-                        ' Comma delimiters also split every comma decimal in two, so the pairs are
-                        ' joined again. Example: "12:00,21,5,45,0" splits into 12:00 / 21 / 5 / 45
-                        ' / 0 and becomes sParts(1) = "21,5" and sParts(2) = "45,0". This assumes
-                        ' every value carries a decimal part.
-                        sParts(1) = sParts(1) & "," & sParts(2)
-                        sParts(2) = sParts(3) & "," & sParts(4)
-                    ElseIf nSensorType = 80 Then
-                        ' Type 80 has five values, so fields 1 to 10 are joined back into
-                        ' positions 1 to 5. The joins must run lowest index first, because each
-                        ' one overwrites a slot that only earlier joins have already read.
-                        sParts(1) = sParts(1) & "," & sParts(2)
-                        sParts(2) = sParts(3) & "," & sParts(4)
-                        sParts(3) = sParts(5) & "," & sParts(6)
-                        sParts(4) = sParts(7) & "," & sParts(8)
-                        sParts(5) = sParts(9) & "," & sParts(10)
-                    End If
-                End If
-                ' Three parse paths. With the machine decimal "." and a period-less file, values
-                ' go through DblFromEuro. With the machine decimal "," and a file using periods,
-                ' they go through DblFromUS. Every other mix uses CDbl, which parses with the
-                ' current culture's decimal separator.
-                If (sRegionalDecimal = ".") And nFromBL2Log Then
-                    ' if it's just old BL2 log
-                    ' careful of implied masks
-                    sTimeLog(nLogCount - 1) = sParts(0)
-                    dTempLog(nLogCount - 1) = DblFromEuro(sParts(1))
-                    If nSensorType = 80 Then
-                        ' MC arrays are written only for type 80. For type 40 they keep whatever
-                        ' they held before, and the grid and InfoBox show them only when the type
-                        ' is 80.
-                        dMc1Log(nLogCount - 1) = DblFromEuro(sParts(2))
-                        dMc2Log(nLogCount - 1) = DblFromEuro(sParts(3))
-                        dMc3Log(nLogCount - 1) = DblFromEuro(sParts(4))
-                        dRhLog(nLogCount - 1) = DblFromEuro(sParts(5))
-                    Else
-                        dRhLog(nLogCount - 1) = DblFromEuro(sParts(2))
-                    End If
-                ElseIf (sRegionalDecimal = "," And Not nFromBL2Log) Then
-                    ' should be data written by the BL2 version after 2.2
-                    sTimeLog(nLogCount - 1) = sParts(0)
-                    dTempLog(nLogCount - 1) = DblFromUS(sParts(1))
-                    If nSensorType = 80 Then
-                        dMc1Log(nLogCount - 1) = DblFromUS(sParts(2))
-                        dMc2Log(nLogCount - 1) = DblFromUS(sParts(3))
-                        dMc3Log(nLogCount - 1) = DblFromUS(sParts(4))
-                        dRhLog(nLogCount - 1) = DblFromUS(sParts(5))
-                    Else
-                        dRhLog(nLogCount - 1) = DblFromUS(sParts(2))
-                    End If
-                Else
-                    ' should be data written by the BL2 version after 2.2
-                    sTimeLog(nLogCount - 1) = sParts(0)
-                    dTempLog(nLogCount - 1) = CDbl(sParts(1))
-                    If nSensorType = 80 Then
-                        dMc1Log(nLogCount - 1) = CDbl(sParts(2))
-                        dMc2Log(nLogCount - 1) = CDbl(sParts(3))
-                        dMc3Log(nLogCount - 1) = CDbl(sParts(4))
-                        dRhLog(nLogCount - 1) = CDbl(sParts(5))
-                    Else
-                        dRhLog(nLogCount - 1) = CDbl(sParts(2))
-                    End If
-
-                End If
+                ' yep, tabs and or euro commas
+                nFromEuro = 0
+                tfp.Delimiters = New String() {vbTab}
             End If
-        End While
 
-        ' TimeSpan.Milliseconds is only the 0–999 part of the elapsed time, so a 1.25 s read
-        ' prints as 250ms.
-        Debug.Print("ReadLogFile = " & Format(Now.Subtract(dStart).Milliseconds, "0") & "ms")
+            ' Like nFromEuro, this holds only -1 (true) or 0, so the bitwise And and Not tests below
+            ' work as logical ones; any other nonzero value would not.
+            Dim nFromBL2Log As Integer           ' BL2 version of log file has decimal point in data
+
+            While Not tfp.EndOfData
+                sParts = tfp.ReadFields()
+                If sParts.Length = 0 Then
+                    ' ignore it, must be empty line
+                Else
+
+                    ' The count is raised before storing, so each record lands at index nLogCount - 1.
+                    ' Nothing here resizes the log arrays, so they must hold at least as many entries
+                    ' as the file has records.
+                    nLogCount = nLogCount + 1                   ' count of records in this log
+                    ' Format and sensor type are decided from the first record only and then applied
+                    ' to every later line. A first temperature field with no period sets nFromBL2Log
+                    ' to -1.
+                    If nLogCount = 1 Then
+                        ' check if we are reading older BL2 version log file
+                        If InStr(sParts(1), ".") = 0 Then
+                            nFromBL2Log = -1
+                        Else
+                            nFromBL2Log = 0
+                        End If
+                        ' Fewer than 6 fields means type 40 (time, temperature, RH); 6 or more means
+                        ' type 80 with three MC values. A type 40 line with comma decimals splits into
+                        ' 5 fields, so it still stays below 6; a type 80 one splits into 11.
+                        If sParts.Length < 6 Then
+                            nSensorType = 40                ' older BL2 version
+                        Else
+                            nSensorType = 80                ' BL2R version
+                        End If
+                    End If
+                    ' if we are reading older BL2 version log file 
+                    If (nFromEuro And nFromBL2Log) Then
+                        ' if it's from Euro CSV file with comma decimal marks, we have to deal with the extra comma decimal point
+                        If nSensorType = 40 Then
+                            ' Comma delimiters also split every comma decimal in two, so the pairs are
+                            ' joined again. Example: "12:00,21,5,45,0" splits into 12:00 / 21 / 5 / 45
+                            ' / 0 and becomes sParts(1) = "21,5" and sParts(2) = "45,0". This assumes
+                            ' every value carries a decimal part.
+                            sParts(1) = sParts(1) & "," & sParts(2)
+                            sParts(2) = sParts(3) & "," & sParts(4)
+                        ElseIf nSensorType = 80 Then
+                            ' Type 80 has five values, so fields 1 to 10 are joined back into
+                            ' positions 1 to 5. The joins must run lowest index first, because each
+                            ' one overwrites a slot that only earlier joins have already read.
+                            sParts(1) = sParts(1) & "," & sParts(2)
+                            sParts(2) = sParts(3) & "," & sParts(4)
+                            sParts(3) = sParts(5) & "," & sParts(6)
+                            sParts(4) = sParts(7) & "," & sParts(8)
+                            sParts(5) = sParts(9) & "," & sParts(10)
+                        End If
+                    End If
+                    ' Three parse paths. With the machine decimal "." and a period-less file, values
+                    ' go through DblFromEuro. With the machine decimal "," and a file using periods,
+                    ' they go through DblFromUS. Every other mix uses CDbl, which parses with the
+                    ' current culture's decimal separator.
+                    If (sRegionalDecimal = ".") And nFromBL2Log Then
+                        ' if it's just old BL2 log
+                        ' careful of implied masks
+                        sTimeLog(nLogCount - 1) = sParts(0)
+                        dTempLog(nLogCount - 1) = DblFromEuro(sParts(1))
+                        If nSensorType = 80 Then
+                            ' MC arrays are written only for type 80. For type 40 they keep whatever
+                            ' they held before, and the grid and InfoBox show them only when the type
+                            ' is 80.
+                            dMc1Log(nLogCount - 1) = DblFromEuro(sParts(2))
+                            dMc2Log(nLogCount - 1) = DblFromEuro(sParts(3))
+                            dMc3Log(nLogCount - 1) = DblFromEuro(sParts(4))
+                            dRhLog(nLogCount - 1) = DblFromEuro(sParts(5))
+                        Else
+                            dRhLog(nLogCount - 1) = DblFromEuro(sParts(2))
+                        End If
+                    ElseIf (sRegionalDecimal = "," And Not nFromBL2Log) Then
+                        ' should be data written by the BL2 version after 2.2
+                        sTimeLog(nLogCount - 1) = sParts(0)
+                        dTempLog(nLogCount - 1) = DblFromUS(sParts(1))
+                        If nSensorType = 80 Then
+                            dMc1Log(nLogCount - 1) = DblFromUS(sParts(2))
+                            dMc2Log(nLogCount - 1) = DblFromUS(sParts(3))
+                            dMc3Log(nLogCount - 1) = DblFromUS(sParts(4))
+                            dRhLog(nLogCount - 1) = DblFromUS(sParts(5))
+                        Else
+                            dRhLog(nLogCount - 1) = DblFromUS(sParts(2))
+                        End If
+                    Else
+                        ' should be data written by the BL2 version after 2.2
+                        sTimeLog(nLogCount - 1) = sParts(0)
+                        dTempLog(nLogCount - 1) = CDbl(sParts(1))
+                        If nSensorType = 80 Then
+                            dMc1Log(nLogCount - 1) = CDbl(sParts(2))
+                            dMc2Log(nLogCount - 1) = CDbl(sParts(3))
+                            dMc3Log(nLogCount - 1) = CDbl(sParts(4))
+                            dRhLog(nLogCount - 1) = CDbl(sParts(5))
+                        Else
+                            dRhLog(nLogCount - 1) = CDbl(sParts(2))
+                        End If
+
+                    End If
+                End If
+            End While
+        End Using
+
+        Debug.Print("ReadLogFile = " & Format(Now.Subtract(dStart).TotalMilliseconds, "0") & "ms")
 
     End Sub
 
@@ -380,7 +380,7 @@ Public Class frmTable
                     Grid1.Item(ct, ir).Value = Format(dew, "0.0")
                 End If
             Next
-            Debug.Print("LoadGrid = " & Format(Now.Subtract(dStart).Milliseconds, "0") & "ms")
+            Debug.Print("LoadGrid = " & Format(Now.Subtract(dStart).TotalMilliseconds, "0") & "ms")
         End If
     End Sub
 

@@ -48,6 +48,11 @@ Public Class FactoryTests
         Dim dev = NewLogger("PBL3", 40)
         Program(dev, sHex, DialogResult.No)
         Assert.Equal(0, dev.FirmwareBlocks)
+        ' An extended segment address record, which the loader does not handle.
+        IO.File.WriteAllText("segment.hex", ":020000021000EC" & vbCrLf & IO.File.ReadAllText(sHex))
+        Program(dev, IO.Path.GetFullPath("segment.hex"), DialogResult.Yes)
+        Assert.Equal("ERROR: The HEX file contains an unhandled record type: 2", Messages.Last())
+        Assert.Equal(0, dev.FirmwareBlocks)
         Dim f = Program(dev, sHex, DialogResult.Yes)
         Assert.Equal({"Program the BL2 device firmware - Are you sure?", "SUCCESS: The BL2 has been programmed successfully."}, Messages)
         Run(Sub() f.Dispose())
@@ -136,6 +141,10 @@ Public Class FactoryTests
         Assert.StartsWith("Serial num" & vbTab & "Read start" & vbTab, sRows(0))
         Assert.StartsWith("1234" & vbTab, sRows(2))
         Assert.Equal(2, Messages.Count)
+        ' An empty log saves no log file, so there is no name for the report.
+        WithLogger(NewLogger("PBL2r3", 40), Sub() Run(Sub() Click(MainWindow(), "btnTimingTest")))
+        Assert.StartsWith("Serial num" & vbTab & "1234" & vbCr, Messages.Single())
+        Assert.Equal(4, IO.File.ReadAllLines("BL2-TIMING.CSV").Length)
     End Sub
 
 End Class

@@ -62,6 +62,14 @@ Public Class ReadDeviceTests
                 Click(MainWindow(), "btnRead")
                 Assert.Equal({"The BL2 device was not found.  Make sure it is plugged in and try again."}, Messages)
             End Sub)
+        ' Registered, but its port does not open.
+        WithLogger(NewLogger("PBL2r3", 40), Sub() Run(Sub()
+                                                          IO.File.Delete("COM7")
+                                                          Dim f = MainWindow()
+                                                          Click(f, "btnRead")
+                                                          Assert.Single(Messages)
+                                                          Assert.True(f.Enabled)
+                                                      End Sub))
     End Sub
 
     <Fact>

@@ -21,6 +21,11 @@ Public Class TableTests
                 Assert.Equal({40, 2}, {nSensorType, nLogCount})
                 Assert.Equal("Log tab.txt", f.Text)
                 Assert.Equal({"3/1/2026 10:01", "71.6", "47.5"}, {f.Grid1.Item(0, 1).Value, f.Grid1.Item(1, 1).Value, f.Grid1.Item(2, 1).Value})
+                ' The file is let go, also when its values do not parse.
+                IO.File.Open(sTab, IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None).Dispose()
+                FilePath = LogFile("bad.txt", "3/1/2026 10:00" & vbTab & "n/a" & vbTab & "45.0" & vbCrLf)
+                Assert.ThrowsAny(Of Exception)(Sub() Click(f, "btnOpen"))
+                IO.File.Open("bad.txt", IO.FileMode.Open, IO.FileAccess.ReadWrite, IO.FileShare.None).Dispose()
                 f.Close()
             End Sub)
         Dim forms = {({"3/1/2026 10:00,70.7,40.0,35.0,28.5,45.0"}, 80, {70.7, 40, 35, 28.5, 45}),
@@ -71,6 +76,14 @@ Public Class TableTests
                 Assert.Contains("Dewpoint=0" & vbCrLf, Ini())
                 Assert.Equal({-3, 1, 0}, {nMcSpId2, nCelsius, nDew})
                 Assert.Equal("Temperature °C Alarm", main.capTempAlarm.Text)
+                ' With no species listed, no combo has a selection, and the ids are kept.
+                Dim nCount As Integer = nSpeciesCount
+                nSpeciesCount = 0
+                f = Shown(Global.Zenlenor.BL2.My.MyProject.Forms.frmSettings)
+                f.optTempC.Checked = False
+                Click(f, "btnClose")
+                nSpeciesCount = nCount
+                Assert.Equal({-3, 0}, {nMcSpId2, nCelsius})
                 WriteIniSetting("General", "McSp2", "1")
                 WriteIniSetting("General", "Celsius", "0")
                 WriteIniSetting("General", "Dewpoint", "1")
