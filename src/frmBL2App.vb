@@ -1244,7 +1244,7 @@ Public Class frmBL2App
                 ' Start the byte buffer empty so GetBluePegLog always gets an array, even when the
                 ' sensor type skips the read.
                 Dim bData() As Byte = {}
-                If nSensorType = 80 Or nSensorType = 40 Then
+                If nSensorType = SENSOR_TRACKER Or nSensorType = SENSOR_BLUEPEG Then
                     nCommErr += GetBluePegLog(nLogCount, bData, nMem32k, nLargeMemory, sLogTime,
                         nInterval, nCycle, nSensorType)
                 Else
@@ -1872,7 +1872,7 @@ Public Class frmBL2App
                 nLargeMemory = &HFF
                 nHiResReplyOff = &HFF
                 nLoggingReplyOff = &H80
-                nSensorType = &HFF
+                nSensorType = SENSOR_NOREADING
             End If
 
             GetEmcAlarmLimits(bReply, nCommErr)
@@ -1996,10 +1996,10 @@ Public Class frmBL2App
             nSensorCount = bData(0)
 
             If nSensorCount > 0 Then
-                If nSensorType = 80 Then
+                If nSensorType = SENSOR_TRACKER Then
                     ParseTrackerLog(bData, sLogTime, nInterval, nCycle)
                 Else
-                    If nSensorType = 40 Then
+                    If nSensorType = SENSOR_BLUEPEG Then
                         ParseLog(bData, sLogTime, nInterval, nCycle)
                     End If
                 End If
@@ -2571,7 +2571,7 @@ Public Class frmBL2App
         Dim nI As Integer
 
         sOut = ""
-        If nSensorType = 80 Then
+        If nSensorType = SENSOR_TRACKER Then
             sOut = ""
             For nI = 0 To nLogCount - 1
                 sOut = sOut & sTimeLog(nI) & vbTab &

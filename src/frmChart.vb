@@ -88,7 +88,7 @@ Public Class frmChart
         ' new series space points by their time values.
         Dim SeriesTemp As Series = Chart1.Series.Add("Temp")
         Dim SeriesRh As Series = Chart1.Series.Add("Rh")
-        If nSensorType = 80 Then
+        If nSensorType = SENSOR_TRACKER Then
             Dim SeriesMc1 As Series = Chart1.Series.Add("Mc1")
             Dim SeriesMc2 As Series = Chart1.Series.Add("Mc2")
             Dim SeriesMc3 As Series = Chart1.Series.Add("Mc3")
@@ -113,7 +113,7 @@ Public Class frmChart
             Call frmTable.CalcMinMax(i, dGpp, dEmc, dDewpoint)
             Chart1.Series("Temp").Points.AddXY(CDate(sTimeLog(i)).ToOADate(), dTempLog(i))
             Chart1.Series("Rh").Points.AddXY(CDate(sTimeLog(i)).ToOADate(), dRhLog(i))
-            If nSensorType = 80 Then
+            If nSensorType = SENSOR_TRACKER Then
                 Chart1.Series("Mc1").Points.AddXY(CDate(sTimeLog(i)).ToOADate(), dMc1Log(i))
                 Chart1.Series("Mc2").Points.AddXY(CDate(sTimeLog(i)).ToOADate(), dMc2Log(i))
                 Chart1.Series("Mc3").Points.AddXY(CDate(sTimeLog(i)).ToOADate(), dMc3Log(i))
@@ -146,7 +146,7 @@ Public Class frmChart
             Chart1.Series("Temp").Name = "Temp °C"
         End If
         Chart1.Series("Rh").Name = "RH %"
-        If nSensorType = 80 Then
+        If nSensorType = SENSOR_TRACKER Then
             Chart1.Series("Mc1").Name = "MC1 %"
             Chart1.Series("Mc2").Name = "MC2 %"
             Chart1.Series("Mc3").Name = "MC3 %"
@@ -235,7 +235,7 @@ Public Class frmChart
                 ' at the empty-log check and never reaches the Substring on the now empty name.
                 nLogCount = 0
                 ' Any value other than 80 keeps the MC series out of the next chart.
-                nSensorType = &HFF
+                nSensorType = SENSOR_NOREADING
                 Call DrawChart(frmBL2App.sLogFile)
             End If
         End If

@@ -101,7 +101,7 @@ Public Class frmTable
             nLogCount = 0
             ' &HFF matches neither 40 nor 80, so no MC columns or values are used until a record sets
             ' the type.
-            nSensorType = &HFF
+            nSensorType = SENSOR_NOREADING
 
             Dim nFromEuro As Integer
 
@@ -145,22 +145,22 @@ Public Class frmTable
                         ' type 80 with three MC values. A type 40 line with comma decimals splits into
                         ' 5 fields, so it still stays below 6; a type 80 one splits into 11.
                         If sParts.Length < 6 Then
-                            nSensorType = 40                ' older BL2 version
+                            nSensorType = SENSOR_BLUEPEG    ' older BL2 version
                         Else
-                            nSensorType = 80                ' BL2R version
+                            nSensorType = SENSOR_TRACKER    ' BL2R version
                         End If
                     End If
                     ' if we are reading older BL2 version log file 
                     If (nFromEuro And nFromBL2Log) Then
                         ' if it's from Euro CSV file with comma decimal marks, we have to deal with the extra comma decimal point
-                        If nSensorType = 40 Then
+                        If nSensorType = SENSOR_BLUEPEG Then
                             ' Comma delimiters also split every comma decimal in two, so the pairs are
                             ' joined again. Example: "12:00,21,5,45,0" splits into 12:00 / 21 / 5 / 45
                             ' / 0 and becomes sParts(1) = "21,5" and sParts(2) = "45,0". This assumes
                             ' every value carries a decimal part.
                             sParts(1) = sParts(1) & "," & sParts(2)
                             sParts(2) = sParts(3) & "," & sParts(4)
-                        ElseIf nSensorType = 80 Then
+                        ElseIf nSensorType = SENSOR_TRACKER Then
                             ' Type 80 has five values, so fields 1 to 10 are joined back into
                             ' positions 1 to 5. The joins must run lowest index first, because each
                             ' one overwrites a slot that only earlier joins have already read.
@@ -180,7 +180,7 @@ Public Class frmTable
                         ' careful of implied masks
                         sTimeLog(nLogCount - 1) = sParts(0)
                         dTempLog(nLogCount - 1) = DblFromEuro(sParts(1))
-                        If nSensorType = 80 Then
+                        If nSensorType = SENSOR_TRACKER Then
                             ' MC arrays are written only for type 80. For type 40 they keep whatever
                             ' they held before, and the grid and InfoBox show them only when the type
                             ' is 80.
@@ -195,7 +195,7 @@ Public Class frmTable
                         ' should be data written by the BL2 version after 2.2
                         sTimeLog(nLogCount - 1) = sParts(0)
                         dTempLog(nLogCount - 1) = DblFromUS(sParts(1))
-                        If nSensorType = 80 Then
+                        If nSensorType = SENSOR_TRACKER Then
                             dMc1Log(nLogCount - 1) = DblFromUS(sParts(2))
                             dMc2Log(nLogCount - 1) = DblFromUS(sParts(3))
                             dMc3Log(nLogCount - 1) = DblFromUS(sParts(4))
@@ -207,7 +207,7 @@ Public Class frmTable
                         ' should be data written by the BL2 version after 2.2
                         sTimeLog(nLogCount - 1) = sParts(0)
                         dTempLog(nLogCount - 1) = CDbl(sParts(1))
-                        If nSensorType = 80 Then
+                        If nSensorType = SENSOR_TRACKER Then
                             dMc1Log(nLogCount - 1) = CDbl(sParts(2))
                             dMc2Log(nLogCount - 1) = CDbl(sParts(3))
                             dMc3Log(nLogCount - 1) = CDbl(sParts(4))
@@ -249,7 +249,7 @@ Public Class frmTable
         'add the 3 default columns
         ct = 3
         'If sensor type mc, we need 3 more
-        If nSensorType = 80 Then ct = 6
+        If nSensorType = SENSOR_TRACKER Then ct = 6
         'add 1 for AH GPP column if wanted
         If nAhGpp <> 0 Then ct += 1
         'and 1 more for Emc if wanted
@@ -291,7 +291,7 @@ Public Class frmTable
         End If
         ir += 1
         Grid1.Columns(ir).Name = "RH %"
-        If nSensorType = 80 Then
+        If nSensorType = SENSOR_TRACKER Then
             ' mc columns
             ir += 1
             Grid1.Columns(ir).Name = "MC1 %"
@@ -355,7 +355,7 @@ Public Class frmTable
                 ct = 2
                 ' ct restarts at 2 (the RH column) for each row and is raised before each write,
                 ' keeping the order used for the column names.
-                If nSensorType = 80 Then
+                If nSensorType = SENSOR_TRACKER Then
                     ct += 1
                     Grid1.Item(ct, ir).Value = Format(dMc1Log(ir), "0.0")
                     ct += 1
@@ -423,7 +423,7 @@ Public Class frmTable
             ' With the path cleared, later Delete clicks ask for a file first. A count of 0 and
             ' type &HFF make LoadGrid show the empty message.
             nLogCount = 0
-            nSensorType = &HFF
+            nSensorType = SENSOR_NOREADING
 
             LoadGrid(frmBL2App.sLogFile)
 
@@ -448,7 +448,7 @@ Public Class frmTable
         msg = msg & "RH %" & vbTab & vbTab & Format(maxRh, "0.0")
         msg = msg & "  /  " & Format(minRh, "0.0") & vbCr & vbCr
 
-        If nSensorType = 80 Then
+        If nSensorType = SENSOR_TRACKER Then
             msg = msg & "MC1 %" & vbTab & vbTab & Format(maxMc1, "0.0")
             msg = msg & "  /  " & Format(minMc1, "0.0") & vbCr & vbCr
             msg = msg & "MC2 %" & vbTab & vbTab & Format(maxMc2, "0.0")
@@ -521,7 +521,7 @@ Public Class frmTable
         ' MC extremes are tracked only for type 80, matching where the MC arrays are filled. AH,
         ' EMC and dewpoint are always tracked, but InfoBox shows them only when their option is
         ' on.
-        If nSensorType = 80 Then
+        If nSensorType = SENSOR_TRACKER Then
             If maxMc1 < dMc1Log(n) Then maxMc1 = dMc1Log(n)
             If minMc1 > dMc1Log(n) Then minMc1 = dMc1Log(n)
             If maxMc2 < dMc2Log(n) Then maxMc2 = dMc2Log(n)
