@@ -108,7 +108,7 @@ Module Module1
     End Structure
     Public Const MAX_SPECIES_COUNT As Integer = 99
     Public nSpeciesCount As Integer   ' valid entries in the array
-    Public Species(MAX_SPECIES_COUNT - 1) As SPECIESTYPE
+    Public Species(MAX_SPECIES_COUNT - 1) As SpeciesType
 
     Public nMcSpId1 As Integer          ' Species element to be used for MC1
     Public nMcSpId2 As Integer          ' Species element to be used for MC2

@@ -251,8 +251,8 @@ Public Class frmFirmware
 
         'Confirm programming request
         Dim ri As Integer = MsgBox("Program the BL2 device firmware - Are you sure?", MsgBoxStyle.YesNo + MsgBoxStyle.Question + MsgBoxStyle.DefaultButton2, "Confirm")
-        ' 6 is the Yes result; DefaultButton2 makes No the default.
-        If ri <> 6 Then Exit Sub
+        ' DefaultButton2 makes No the default.
+        If ri <> MsgBoxResult.Yes Then Exit Sub
 
         'Load the specified firmware hex file
         Dim bMemory() As Byte = {}, nMemCount As Integer
