@@ -2049,7 +2049,7 @@ Public Class frmBL2App
 
                 ' Same timestamp rule as the tracker log: nInterval is in device cycles and nCycle
                 ' is the cycle length in seconds.
-                dTime = DateAdd("s", CDbl(nInterval * nCycle * (nLogCount - 1)), RawTimeToDate(sLogTime))
+                dTime = DateAdd("s", nInterval * nCycle * (nLogCount - 1), RawTimeToDate(sLogTime))
 
                 sTime = Format(dTime, "Short Date") & " " & Format(dTime, "Short Time")
 
@@ -2104,16 +2104,16 @@ Public Class frmBL2App
                 nB3 = bData(2 + i * 8) 'Mc1 byte 2
                 ' Only the high nibble belongs to the MC value. The low nibble is kept separately
                 ' for the temperature.
-                Dim nB23_3 As Integer = CInt(nB3) And &HF0
-                nB3 = CInt(nB3) Mod 16
+                Dim nB23_3 As Integer = nB3 And &HF0
+                nB3 = nB3 Mod 16
                 nB5 = bData(3 + i * 8) 'Mc2 byte 1
                 nB6 = bData(4 + i * 8) 'Mc2 byte 2
-                Dim nB56_4 As Integer = CInt(nB6) And &HF0
-                nB6 = CInt(nB6) Mod 16
+                Dim nB56_4 As Integer = nB6 And &HF0
+                nB6 = nB6 Mod 16
                 nB7 = bData(5 + i * 8) 'Mc3 byte 1
                 nB8 = bData(6 + i * 8) 'Mc3 byte 2
-                Dim nB78_5 As Integer = CInt(nB8) And &HF0
-                nB8 = CInt(nB8) Mod 16
+                Dim nB78_5 As Integer = nB8 And &HF0
+                nB8 = nB8 Mod 16
                 Dim nEmc9 As Integer = bData(7 + i * 8)
                 Dim nB10 As Integer = bData(8 + i * 8)
                 Dim nB910_6 As Integer = nB10 And &HF0
@@ -2146,7 +2146,7 @@ Public Class frmBL2App
                 ' nLogCount runs on across blocks, so record k (counting from 0) is stamped k *
                 ' nInterval * nCycle seconds after the log start. For example, with 9 cycles of 34
                 ' s, each record is 306 s after the one before it.
-                dTime = DateAdd("s", CDbl(nInterval * nCycle * (nLogCount - 1)), RawTimeToDate(sLogTime))
+                dTime = DateAdd("s", nInterval * nCycle * (nLogCount - 1), RawTimeToDate(sLogTime))
 
                 sTime = Format(dTime, "Short Date") & " " & Format(dTime, "Short Time")
 

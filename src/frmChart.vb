@@ -15,10 +15,10 @@ Public Class frmChart
     Private Sub frmChart_Load(sender As Object, e As EventArgs) Handles Me.Load
 
         ' Set standard position and size if ini setting = 0
-        Dim ChartLeft As Integer = CInt(GetIniSetting("General", "ChartLeft", CStr(0)))
-        Dim ChartTop As Integer = CInt(GetIniSetting("General", "ChartTop", CStr(0)))
-        Dim ChartWidth As Integer = CInt(GetIniSetting("General", "ChartWidth", CStr(0)))
-        Dim ChartHeight As Integer = CInt(GetIniSetting("General", "ChartHeight", CStr(0)))
+        Dim ChartLeft As Integer = CInt(GetIniSetting("General", "ChartLeft", "0"))
+        Dim ChartTop As Integer = CInt(GetIniSetting("General", "ChartTop", "0"))
+        Dim ChartWidth As Integer = CInt(GetIniSetting("General", "ChartWidth", "0"))
+        Dim ChartHeight As Integer = CInt(GetIniSetting("General", "ChartHeight", "0"))
         ' Negative saved positions are clamped to 0 before the check below.
         If ChartLeft < 0 Then ChartLeft = 0
         If ChartTop < 0 Then ChartTop = 0
