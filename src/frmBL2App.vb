@@ -1832,7 +1832,6 @@ Public Class frmBL2App
                 ' A zero byte here means the alarm has tripped, so the warning label is shown.
                 nReplyRhAlarm = bReply(&H3A)
                 nReplyTempAlarm = bReply(&H3B)
-                Dim nReplyEmcAlarm = 0
                 HideAlarms()
                 If nReplyRhAlarm = 0 Then lblShowRhAlarm.Visible = True
                 If nReplyTempAlarm = 0 Then lblShowTempAlarm.Visible = True

@@ -86,22 +86,22 @@ Public Class frmChart
         Chart1.Series.Clear()
         ' Series are rebuilt on every draw, which removes the designer's index-based Series1. The
         ' new series space points by their time values.
-        Dim SeriesTemp As Series = Chart1.Series.Add("Temp")
-        Dim SeriesRh As Series = Chart1.Series.Add("Rh")
+        Chart1.Series.Add("Temp")
+        Chart1.Series.Add("Rh")
         If nSensorType = SENSOR_TRACKER Then
-            Dim SeriesMc1 As Series = Chart1.Series.Add("Mc1")
-            Dim SeriesMc2 As Series = Chart1.Series.Add("Mc2")
-            Dim SeriesMc3 As Series = Chart1.Series.Add("Mc3")
+            Chart1.Series.Add("Mc1")
+            Chart1.Series.Add("Mc2")
+            Chart1.Series.Add("Mc3")
         End If
         ' Any nonzero value turns this optional series on. Emc and Dew follow the same rule.
         If nAhGpp Then
-            Dim SeriesGpp As Series = Chart1.Series.Add("Gpp")
+            Chart1.Series.Add("Gpp")
         End If
         If nEmc Then
-            Dim SeriesEmc As Series = Chart1.Series.Add("Emc")
+            Chart1.Series.Add("Emc")
         End If
         If nDew Then
-            Dim SeriesDew As Series = Chart1.Series.Add("Dew")
+            Chart1.Series.Add("Dew")
         End If
 
         ' Add the data points

@@ -1,8 +1,6 @@
 Imports Microsoft.VisualBasic.FileIO.FileSystem
 
 Public Class frmTable
-#Disable Warning IDE1006 ' Naming Styles
-#Enable Warning IDE1006 ' Naming Styles
 
     ' form close event handler to save window size/position
     Private Sub frmTable_FormClosed(ByVal Sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles Me.FormClosed
@@ -89,12 +87,10 @@ Public Class frmTable
 
         Dim sParts() As String
         Dim dStart As Date
-        Dim tfp As FileIO.TextFieldParser
 
         dStart = Now
 
-        tfp = My.Computer.FileSystem.OpenTextFieldParser(sFileSpec)
-        Using tfp
+        Using tfp As FileIO.TextFieldParser = My.Computer.FileSystem.OpenTextFieldParser(sFileSpec)
             tfp.TextFieldType = FileIO.FieldType.Delimited
             tfp.TrimWhiteSpace = True
 
