@@ -2703,20 +2703,20 @@ Public Class frmBL2App
 
         Timer1.Enabled = False
 
-        Dim sFile As String = ""
-        Dim bPort As Boolean = False
+        Dim sReport As String = ""
+        Dim bPassed As Boolean = False
 
         Dim dNow As Date = Date.MinValue
-        bPort = PortOpen()
+        bPassed = PortOpen()
 
-        If bPort Then
+        If bPassed Then
             dNow = Date.Now
             Do Until (Date.Now - dNow).TotalMilliseconds >= 1000
                 Application.DoEvents()
             Loop
 
-            bPort = GetM() = 0
-            sFile += txtStatus.Text & vbCrLf
+            bPassed = GetM() = 0
+            sReport += txtStatus.Text & vbCrLf
         Else
             UpdateStatus("TestMode: No BL2 plugged in")
             Timer1.Enabled = True
@@ -2732,37 +2732,37 @@ Public Class frmBL2App
 
         ' Each step runs only if every step before it passed, and every result is written to the
         ' report.
-        If bPort Then
-            bPort = ClrLog() = 0
-            If bPort Then
-                sFile += "PASSED ClrLog" & vbCrLf
+        If bPassed Then
+            bPassed = ClrLog() = 0
+            If bPassed Then
+                sReport += "PASSED ClrLog" & vbCrLf
             Else
-                sFile += "FAILED ClrLog" & vbCrLf
+                sReport += "FAILED ClrLog" & vbCrLf
             End If
         End If
 
-        If bPort Then
-            bPort = SetSn() = 0
-            If bPort Then
-                sFile += "PASSED SetSn " & txtSn.Text & vbCr
+        If bPassed Then
+            bPassed = SetSn() = 0
+            If bPassed Then
+                sReport += "PASSED SetSn " & txtSn.Text & vbCr
             Else
-                sFile += "FAILED SetSn " & txtSn.Text & vbCr
+                sReport += "FAILED SetSn " & txtSn.Text & vbCr
             End If
         End If
 
         Dim sSn As String = ""
-        If bPort Then
-            bPort = GetSn(sSn) = 0
-            If bPort Then
-                sFile += "PASSED GetSn " & Format(sSn, "") & vbCrLf
+        If bPassed Then
+            bPassed = GetSn(sSn) = 0
+            If bPassed Then
+                sReport += "PASSED GetSn " & Format(sSn, "") & vbCrLf
             Else
-                sFile += "FAILED GetSn " & Format(sSn, "") & vbCrLf
+                sReport += "FAILED GetSn " & Format(sSn, "") & vbCrLf
             End If
         End If
 
         ' Fixed factory settings: 30 s interval, limits wide open, 212 and 32 read as °F when
         ' Fahrenheit is set, beep on, and hold off.
-        If bPort Then
+        If bPassed Then
             txtLogDesc.Text = "SN" & Format(txtSn.Text, "") & " TEST"
             cboInterval.SelectedIndex = 0
             txtEmcHi.Text = "100"
@@ -2774,11 +2774,11 @@ Public Class frmBL2App
             chkBeep.Checked = True
             chkHold.Checked = False
 
-            bPort = StartNewLog() = 0
-            If bPort Then
-                sFile += "PASSED StartNewLog " & txtSn.Text & vbCrLf
+            bPassed = StartNewLog() = 0
+            If bPassed Then
+                sReport += "PASSED StartNewLog " & txtSn.Text & vbCrLf
             Else
-                sFile += "FAILED StartNewLog " & txtSn.Text & vbCrLf
+                sReport += "FAILED StartNewLog " & txtSn.Text & vbCrLf
             End If
         End If
 
@@ -2786,11 +2786,11 @@ Public Class frmBL2App
 
         ' The report path is relative, so it lands in the current directory, not DATA. A rerun
         ' with the same serial number overwrites it.
-        Dim sCsv As String = "SN" & txtSn.Text & "-INIT.TXT"
-        sFile = Now & vbCrLf & sFile
-        My.Computer.FileSystem.WriteAllText(sCsv, sFile, False)
+        Dim sReportFile As String = "SN" & txtSn.Text & "-INIT.TXT"
+        sReport = Now & vbCrLf & sReport
+        My.Computer.FileSystem.WriteAllText(sReportFile, sReport, False)
 
-        MsgBox(sFile, MsgBoxStyle.Information, Nothing)
+        MsgBox(sReport, MsgBoxStyle.Information, Nothing)
         If MsgBoxResult.Yes = MsgBox("Increment to next Serial Number?", MsgBoxStyle.YesNo, Nothing) Then
             Dim nSn As Integer
             If Integer.TryParse(txtSn.Text, nSn) Then
@@ -2817,11 +2817,11 @@ Public Class frmBL2App
         Dim nInterval As Integer = 0
         Dim nCycle As Integer = 0
         Dim dEnd As Date
-        Dim s As String
-        Dim x As Integer
-        Dim y As String
-        Dim h1 As String
-        Dim f As String
+        Dim sReport As String
+        Dim nReadSecs As Integer
+        Dim sRow As String
+        Dim sHeader As String
+        Dim sFile As String
 
 
         If PortOpen() Then
@@ -2846,35 +2846,35 @@ Public Class frmBL2App
 
         dEnd = Now
 
-        s = "Serial num" & vbTab & txtSn.Text & vbCr
-        s += "Read start" & vbTab & dStart.ToString & vbCr
-        s += "Read done" & vbTab & dEnd.ToString & vbCr
-        x = DateDiff("s", dStart, dEnd)
-        s += "Read secs" & vbTab & x.ToString & vbCrLf
+        sReport = "Serial num" & vbTab & txtSn.Text & vbCr
+        sReport += "Read start" & vbTab & dStart.ToString & vbCr
+        sReport += "Read done" & vbTab & dEnd.ToString & vbCr
+        nReadSecs = DateDiff("s", dStart, dEnd)
+        sReport += "Read secs" & vbTab & nReadSecs.ToString & vbCrLf
 
 
-        y = txtSn.Text & vbTab
-        y += dStart.ToString & vbTab
-        y += dEnd.ToString & vbTab
-        y += x.ToString & vbTab
+        sRow = txtSn.Text & vbTab
+        sRow += dStart.ToString & vbTab
+        sRow += dEnd.ToString & vbTab
+        sRow += nReadSecs.ToString & vbTab
 
-        h1 = "Serial num" & vbTab
-        h1 += "Read start" & vbTab
-        h1 += "Read done" & vbTab
-        h1 += "Read secs" & vbTab
+        sHeader = "Serial num" & vbTab
+        sHeader += "Read start" & vbTab
+        sHeader += "Read done" & vbTab
+        sHeader += "Read secs" & vbTab
 
 
-        s += "Count" & vbTab & vbTab & nLogCount.ToString & vbCr
-        s += "Interval" & vbTab & vbTab & nInterval.ToString & vbCr
-        s += "Cycle" & vbTab & vbTab & nCycle.ToString & vbCr
+        sReport += "Count" & vbTab & vbTab & nLogCount.ToString & vbCr
+        sReport += "Interval" & vbTab & vbTab & nInterval.ToString & vbCr
+        sReport += "Cycle" & vbTab & vbTab & nCycle.ToString & vbCr
 
-        y += nLogCount.ToString & vbTab
-        y += nInterval.ToString & vbTab
-        y += nCycle.ToString & vbTab
+        sRow += nLogCount.ToString & vbTab
+        sRow += nInterval.ToString & vbTab
+        sRow += nCycle.ToString & vbTab
 
-        h1 += "Count" & vbTab
-        h1 += "Interval" & vbTab
-        h1 += "Cycle" & vbTab
+        sHeader += "Count" & vbTab
+        sHeader += "Interval" & vbTab
+        sHeader += "Cycle" & vbTab
 
         If nLogCount > 0 Then
             Dim dFirst As Date = DateTime.Parse(sTimeLog(0))
@@ -2882,14 +2882,14 @@ Public Class frmBL2App
             Dim nLogSecs As Integer
             Dim nDriftSecs As Integer
 
-            s += "First" & vbTab & vbTab & dFirst.ToString & vbCr
-            s += "Last" & vbTab & vbTab & dLast.ToString & vbCr
+            sReport += "First" & vbTab & vbTab & dFirst.ToString & vbCr
+            sReport += "Last" & vbTab & vbTab & dLast.ToString & vbCr
 
-            y += dFirst.ToString & vbTab
-            y += dLast.ToString & vbTab
+            sRow += dFirst.ToString & vbTab
+            sRow += dLast.ToString & vbTab
 
-            h1 += "First" & vbTab
-            h1 += "Last" & vbTab
+            sHeader += "First" & vbTab
+            sHeader += "Last" & vbTab
 
             nLogSecs = DateDiff("s", dFirst, dLast)
             ' Drift is the number of seconds from the last record's timestamp to the start of the
@@ -2898,38 +2898,38 @@ Public Class frmBL2App
             nDriftSecs = DateDiff("s", dLast, dStart)
 
 
-            s += "Log secs" & vbTab & vbTab & nLogSecs.ToString & vbCrLf
+            sReport += "Log secs" & vbTab & vbTab & nLogSecs.ToString & vbCrLf
             ' The record count expected if records are 30 s apart.
-            s += "LS/30+1" & vbTab & vbTab & (nLogSecs / 30 + 1).ToString & vbCrLf
-            s += "Drift secs" & vbTab & vbTab & nDriftSecs.ToString & vbCrLf
+            sReport += "LS/30+1" & vbTab & vbTab & (nLogSecs / 30 + 1).ToString & vbCrLf
+            sReport += "Drift secs" & vbTab & vbTab & nDriftSecs.ToString & vbCrLf
 
-            y += nLogSecs.ToString & vbTab
-            y += (nLogSecs / 30 + 1).ToString & vbTab
-            y += nDriftSecs.ToString & vbTab
+            sRow += nLogSecs.ToString & vbTab
+            sRow += (nLogSecs / 30 + 1).ToString & vbTab
+            sRow += nDriftSecs.ToString & vbTab
 
-            h1 += "Log secs" & vbTab
-            h1 += "LS/30+1" & vbTab
-            h1 += "Drift secs" & vbTab
+            sHeader += "Log secs" & vbTab
+            sHeader += "LS/30+1" & vbTab
+            sHeader += "Drift secs" & vbTab
 
         End If
 
         ' An empty log saves no log file, so there is no name for the report beside it.
         If sLogFile <> "" Then
-            f = Mid(sLogFile, 1, Len(sLogFile) - 4) & ".TIMING.txt"
-            My.Computer.FileSystem.WriteAllText(f, s, False)
+            sFile = Mid(sLogFile, 1, Len(sLogFile) - 4) & ".TIMING.txt"
+            My.Computer.FileSystem.WriteAllText(sFile, sReport, False)
         End If
 
-        f = "BL2-TIMING.CSV"
-        If Not My.Computer.FileSystem.FileExists(f) Then
-            h1 = Mid(h1, 1, Len(h1) - 1) & vbCrLf
-            My.Computer.FileSystem.WriteAllText(f, h1, False)
+        sFile = "BL2-TIMING.CSV"
+        If Not My.Computer.FileSystem.FileExists(sFile) Then
+            sHeader = Mid(sHeader, 1, Len(sHeader) - 1) & vbCrLf
+            My.Computer.FileSystem.WriteAllText(sFile, sHeader, False)
         End If
 
         ' Drops the trailing tab before ending the row.
-        y = Mid(y, 1, Len(y) - 1) & vbCrLf
-        My.Computer.FileSystem.WriteAllText(f, y, True)
+        sRow = Mid(sRow, 1, Len(sRow) - 1) & vbCrLf
+        My.Computer.FileSystem.WriteAllText(sFile, sRow, True)
 
-        MsgBox(s, MsgBoxStyle.Information, "Done. Unplug now.")
+        MsgBox(sReport, MsgBoxStyle.Information, "Done. Unplug now.")
 
     End Sub
 
