@@ -94,7 +94,7 @@ Public Class frmBL2App
 
     End Sub
 
-    Private Sub frmApp_Load(sender As System.Object, 
+    Private Sub frmBL2App_Load(sender As System.Object, 
             e As System.EventArgs) Handles MyBase.Load
 
         sAppPath = Application.StartupPath
